@@ -11,6 +11,7 @@ Namespace ASP
 ''' </summary>
 Public Class upgrades_step1_aspx
     Inherits Global.upgrades_step1
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Private Shared __initialized As Boolean
     Private Shared __stringResource As Object
@@ -724,10 +725,6 @@ Public Class upgrades_step1_aspx
         ' The explicit Height of 290 px sets the box size, and Rows applies only where that style
         ' is ignored. 290 / 14 is about 20.7 px per row, close to the 20 px line-height set below.
         ctrl.Rows = 14
-        ' The progress log is posted back with the form. Opting out of request validation keeps
-        ' log text that contains angle brackets or similar from failing the whole postback under
-        ' the ValidateInput call in FrameworkInitialize.
-        ctrl.ValidateRequestMode = ValidateRequestMode.Disabled
         DirectCast(ctrl, IAttributeAccessor).SetAttribute("style", "line-height: 20px;")
         Me.__PageInspector_SetTraceData(New Object() {ctrl, Nothing, 12187, 181, False})
         Return ctrl
@@ -1307,8 +1304,8 @@ Public Class upgrades_step1_aspx
         __BuildControlTree(Me)
         Me.AddWrappedFileDependencies(__fileDependencies)
         ' Request validation is switched on for this page. It is lazy: it runs when a request
-        ' collection is first read, and any posted field that looks like markup then throws.
-        ' UpgradeProgress opts out with ValidateRequestMode.Disabled.
+        ' collection is first read, and any posted field that looks like markup then throws. The
+        ' progress log is posted back with the form too, so its text must not look like markup.
         Me.Request.ValidateInput()
     End Sub
 
