@@ -200,7 +200,6 @@ Public Class upgrades_step1
     End Sub
 
     Public Sub CreateArchive(folder As String, exceptions As IList(Of String), archiveName As String)
-        Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
 
         Try
 
@@ -210,6 +209,7 @@ Public Class upgrades_step1
             Dim SplitAccountName() As String = BackupUserName.Text.Split("\")
             Dim NetAccountName As String = SplitAccountName(0)
             Dim SystemAccountName As String = SplitAccountName(1)
+            Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
             Dim identity As WindowsIdentity = Nothing
 
             If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
@@ -226,6 +226,9 @@ Public Class upgrades_step1
             If Not identity Is Nothing Then
                 identity.Dispose()
             End If
+            If Not newImpersonationcontext Is Nothing Then
+                newImpersonationcontext.Dispose()
+            End If
 
         Catch ex As Exception
 
@@ -234,9 +237,7 @@ Public Class upgrades_step1
             Exit Sub
 
         Finally
-            If Not newImpersonationcontext Is Nothing Then
-                newImpersonationcontext.Dispose()
-            End If
+
         End Try
 
     End Sub

@@ -95,6 +95,7 @@ Public Class Site
         End Get
         Set(value As String)
             File.WriteAllText(State & "/services/" & name, value)
+            File.SetUnixFileMode(State & "/services/" & name, CType(&O666, UnixFileMode))
         End Set
     End Property
 

@@ -14,6 +14,7 @@ Public Class StepTests
         Directory.CreateDirectory(Site.Backups)
         Site.Run("chmod", "777 " & Site.Backups)
         File.Delete(Zip)
+        If Directory.Exists(NewBuild) Then Directory.Delete(NewBuild, True)
     End Sub
 
     Private Shared Function Status() As List(Of Object())
@@ -83,7 +84,7 @@ Public Class StepTests
         Assert.All(rows, Sub(r) Assert.Equal(0L, r(0)))
         Assert.Contains("Error = File copy failed", rows(0)(1).ToString())
         Assert.Contains("denied", rows(1)(1).ToString())
-        ' The impersonation ended with the failure: the next step logs on again.
+        ' The impersonation ends with the request: the next step logs on again.
         Site.BackupSettings()
         Assert.Contains("startDBBackup();", New Site().Open().PostBack("BackupWebButton").Html)
     End Sub
@@ -119,7 +120,7 @@ Public Class StepTests
         page.PostBack("RemoveOldFilesButton")
         Assert.Contains("startDownload();", page.Html)
         Assert.Contains("Successful manual backup performed by Site Administrator (PSDOMAIN\admin)", Status().Last()(1).ToString())
-        Dim left = Directory.GetFiles(Site.Backups).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f)
+        Dim left = Directory.GetFiles(Site.Backups).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal)
         Assert.Equal({"Passwordstate20220101000000.bak", "Passwordstate20220101000000.zip", page.Field("BackupFileName") & ".zip", "other.txt"}, left)
     End Sub
 
@@ -132,12 +133,16 @@ Public Class StepTests
         Dim page = New Site().Open().PostBack("ExtractBuildButton")
         Assert.Equal("new", File.ReadAllText(NewBuild & "/new.txt"))
         Assert.Contains("CopyNewBuild();", page.Html)
-        Directory.Delete(NewBuild, True)
     End Sub
 
     <Fact>
     Public Sub ExtractOfACorruptZipSaysSo()
-        File.WriteAllText(Zip, "not a zip")
+        ' A download cut short
+        Dim source As String = Directory.CreateTempSubdirectory().FullName
+        File.WriteAllText(source & "/new.txt", New String("x"c, 1000))
+        IO.Compression.ZipFile.CreateFromDirectory(source, Zip & ".whole")
+        File.WriteAllBytes(Zip, File.ReadAllBytes(Zip & ".whole").Take(100).ToArray())
+        File.Delete(Zip & ".whole")
         Dim page = New Site().Open().PostBack("ExtractBuildButton")
         Assert.StartsWith("It appears the file /upgrades/passwordstate_upgrade.zip is corrupt.", page.Field("UpgradeValid"))
         Assert.Contains("UpgradeError();", page.Html)
@@ -147,6 +152,7 @@ Public Class StepTests
     Public Sub CopyPutsTheBuildInPlaceAndStartsTheServices()
         Directory.CreateDirectory(NewBuild & "/help")
         File.WriteAllText(NewBuild & "/help/copied.html", "copied")
+        Site.Run("chmod", "-R 777 " & NewBuild)
         File.WriteAllText(Zip, "zip")
         Site.Service("Passwordstate Service") = "Stopped"
         Site.Service("Passwordstate-Gateway") = "Stopped"
