@@ -48,9 +48,9 @@ Public Class BrowserTests
 
     <Fact>
     Public Sub FailingStepStopsTheChain()
-        ' A domain not in the AD domains table is not checked when the page opens, so Start stays
-        ' enabled and the wrong password fails the first step.
-        Site.BackupSettings(user:="OTHER\" & Site.Account, password:="wrong")
+        ' The account's domain is not in the AD domains table, so the page opens with Start enabled,
+        ' and the wrong password fails the first step.
+        Site.BackupSettings(password:="wrong")
         Dim progress As String = StartUpgrade("There was an issue stopping one of the Passwordstate Windows Services.")
         Assert.DoesNotContain("Backing up the web files...", progress)
         Assert.Equal("Running", Site.Service("Passwordstate Service"))

@@ -12,7 +12,7 @@ Public Class OpenPageTests
         Assert.Equal(HttpStatusCode.OK, page.Response.StatusCode)
         Assert.Equal(Site.Backups, page.Field("BackupFilePath"))
         Assert.Equal("2", page.Field("BackupsToKeep"))
-        Assert.Equal("PSDOMAIN\" & Site.Account, page.Field("BackupUserName"))
+        Assert.Equal("LOCAL\" & Site.Account, page.Field("BackupUserName"))
         Assert.Equal("False", page.Field("ExcludeDBBackup"))
         Assert.Equal("True", page.Field("PerformBackupBeforeUpgrade"))
         Assert.Matches("^Passwordstate\d{14}$", page.Field("BackupFileName"))

@@ -83,8 +83,9 @@ Public Class Site
         End Using
     End Function
 
-    ' The backup settings the tests start from: the tests' local account, backups before upgrades.
-    Public Shared Sub BackupSettings(Optional path As String = Nothing, Optional user As String = "PSDOMAIN\" & Account, Optional password As String = AccountPassword, Optional excludeDB As Boolean = False, Optional perform As Boolean = True, Optional keep As Integer = 2)
+    ' The backup settings the tests start from: the tests' local account, in a domain that the AD
+    ' domains table does not hold (the account check has tests of its own), backups before upgrades.
+    Public Shared Sub BackupSettings(Optional path As String = Nothing, Optional user As String = "LOCAL\" & Account, Optional password As String = AccountPassword, Optional excludeDB As Boolean = False, Optional perform As Boolean = True, Optional keep As Integer = 2)
         Sql("DELETE FROM BackupSettings")
         Sql("INSERT INTO BackupSettings VALUES (@path, @keep, @user, @password, @exclude, @perform)", "@path", If(path, Backups), "@keep", keep, "@user", user, "@password", password, "@exclude", excludeDB, "@perform", perform)
     End Sub
