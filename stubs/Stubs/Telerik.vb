@@ -17,9 +17,9 @@ Namespace Telerik.Web.UI
         Public ReadOnly Property AjaxSettings As New AjaxSettingsCollection()
         Public ReadOnly Property ClientEvents As New AjaxClientEvents()
 
-        ' Shows the text in a browser alert when the page loads.
+        ' Shows the text in a browser alert when the page loads; each text once.
         Public Sub Alert(ByVal text As String)
-            Page.ClientScript.RegisterStartupScript(GetType(RadAjaxManager), "alert", "window.alert(" & HttpUtility.JavaScriptStringEncode(text, True) & ");", True)
+            Page.ClientScript.RegisterStartupScript(GetType(RadAjaxManager), text, "window.alert(" & HttpUtility.JavaScriptStringEncode(text, True) & ");", True)
         End Sub
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
