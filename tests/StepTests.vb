@@ -152,13 +152,17 @@ Public Class StepTests
     Public Sub CopyPutsTheBuildInPlaceAndStartsTheServices()
         Directory.CreateDirectory(NewBuild & "/help")
         File.WriteAllText(NewBuild & "/help/copied.html", "copied")
+        File.WriteAllText(NewBuild & "/default.aspx", "new page")
         Site.Run("chmod", "-R 777 " & NewBuild)
+        File.WriteAllText(Site.Root & "/default.aspx", "old page")
+        Site.Run("chmod", "666 " & Site.Root & "/default.aspx")
         File.WriteAllText(Zip, "zip")
         Site.Service("Passwordstate Service") = "Stopped"
         Site.Service("Passwordstate-Gateway") = "Stopped"
         Dim page = New Site().Open().PostBack("CopyNewBuildButton")
         Assert.Contains("UpgradeComplete();", page.Html)
         Assert.Equal("copied", File.ReadAllText(Site.Root & "/help/copied.html"))
+        Assert.Equal("new page", File.ReadAllText(Site.Root & "/default.aspx"))
         Assert.Equal("Running", Site.Service("Passwordstate Service"))
         Assert.Equal("Running", Site.Service("Passwordstate-Gateway"))
         Assert.False(File.Exists(Zip))
