@@ -478,6 +478,7 @@ Public Class upgrades_step1
     Protected Sub StopWindowsServiceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopWindowsServiceButton.Click
         ' Stop Windows Service for Passwordstate
         Dim js As String = ""
+        UpgradeValid.Text = "OK"
         Upgrade.UpdateUpgradeLogFile("Stopping of the Passwordstate Windows Service started.")
 
         Try
@@ -959,7 +960,7 @@ Public Class upgrades_step1
         Catch ex As Exception
 
             If ex.Message.IndexOf("Cannot open Passwordstate Service") <> -1 Then
-                UpgradeValid.Text = "There was an error trying to stop the Passwordstate Windows Service. It's possible the account you've specified for Backups and Upgrades doesn't have the permissions to stop this Windows Service."
+                UpgradeValid.Text = "There was an error trying to start the Passwordstate Windows Service. It's possible the account you've specified for Backups and Upgrades doesn't have the permissions to start this Windows Service."
             Else
                 UpgradeValid.Text = ex.Message.ToString() & " - Method = StartWindowsService"
             End If

@@ -7,6 +7,7 @@ Public Class BrowserTests
         Site.Service("Passwordstate Service") = "Running"
         Site.Service("Passwordstate-Gateway") = "Running"
         File.Delete(Site.Root & "/version.txt")
+        File.Delete(Site.Root & "/upgrades/passwordstate_upgrade.zip")
         File.Delete(Site.Root & "/upgrades/UpgradeLog.txt")
         For Each backup In Directory.GetFiles(Site.Backups)
             File.Delete(backup)

@@ -36,16 +36,35 @@ Public Class StepTests
     End Sub
 
     <Fact>
-    Public Sub StopWithoutTheServiceGivesThePagesMessage()
+    Public Sub StopOrStartWithoutTheServiceGivesThePagesMessage()
         File.Delete(Site.State & "/services/Passwordstate Service")
         Try
             Dim page = New Site().Open().PostBack("StopWindowsServiceButton")
             Assert.StartsWith("There was an error trying to stop the Passwordstate Windows Service.", page.Field("UpgradeValid"))
             Assert.Contains("UpgradeError();", page.Html)
             Assert.DoesNotContain("startBackup();", page.Html)
+            Directory.CreateDirectory(NewBuild)
+            page = New Site().Open().PostBack("CopyNewBuildButton")
+            Assert.StartsWith("There was an error trying to start the Passwordstate Windows Service.", page.Field("UpgradeValid"))
+            Assert.Contains("UpgradeError();", page.Html)
+            Assert.DoesNotContain("UpgradeComplete();", page.Html)
         Finally
             Site.Service("Passwordstate Service") = "Running"
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub StartingAgainAfterAFailedStopRunsOnPastTheExtraction()
+        ' The secondary node makes no backup, so no web backup step sets UpgradeValid back to OK.
+        File.Delete(Site.State & "/services/Passwordstate Service")
+        Dim page = New Site().Open("?NavFrom=DefaultHA").PostBack("StopWindowsServiceButton")
+        Assert.Contains("UpgradeError();", page.Html)
+        Site.Service("Passwordstate Service") = "Running"
+        Assert.Contains("startDownload();", page.PostBack("StopWindowsServiceButton").Html)
+        Dim source As String = Directory.CreateTempSubdirectory().FullName
+        Directory.CreateDirectory(source & "/passwordstate")
+        IO.Compression.ZipFile.CreateFromDirectory(source, Zip)
+        Assert.Contains("CopyNewBuild();", page.PostBack("ExtractBuildButton").Html)
     End Sub
 
     <Fact>

@@ -40,10 +40,9 @@ Public Class upgrades_step1_aspx
             __initialized = True
         End If
         ' Server.ScriptTimeout is in seconds. 30,000,000 s is about 347 days (30,000,000 /
-        ' 86,400), so the script timeout never cuts off a request for this page while an upgrade
-        ' step runs. The framework applies this value only when compilation debug mode is off. It
+        ' 86,400). The framework applies this value only when compilation debug mode is off. It
         ' is set in the constructor, so it covers every request this page serves, including each
-        ' partial-page postback.
+        ' partial-page postback, until Page_Load lowers it to 3600 s, one hour.
         Me.Server.ScriptTimeout = 30000000
     End Sub
 
