@@ -5,15 +5,7 @@ Imports System.Web
 Public Class WebDownload
 	Inherits System.Net.WebClient
 
-	Public Property Timeout() As Integer
-		Get
-			Return _Timeout
-		End Get
-		Set(value As Integer)
-			_Timeout = value
-		End Set
-	End Property
-	Private _Timeout As Integer
+	Public Property Timeout As Integer
 
 	Public Sub New()
 		' 3,600,000 milliseconds, one hour.
@@ -23,9 +15,7 @@ Public Class WebDownload
 		Me.Timeout = timeout
 	End Sub
 	Protected Overrides Function GetWebRequest(address As Uri) As WebRequest
-		' Declared As Object, so setting Timeout is late-bound and compiles only with Option
-		' Strict Off.
-		Dim request As Object = MyBase.GetWebRequest(address)
+		Dim request As WebRequest = MyBase.GetWebRequest(address)
 		If request IsNot Nothing Then
 			request.Timeout = Me.Timeout
 		End If
