@@ -205,16 +205,16 @@ Public Class upgrades_step1
 
             Dim fullPath As String = Path.GetFullPath(folder)
             Dim zipPath As String = Path.Combine(fullPath, archiveName)
-            Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+            Dim ImpersonationToken As IntPtr = New IntPtr(0)
             Dim SplitAccountName() As String = BackupUserName.Text.Split("\")
-            Dim NetAccountName As String = SplitAccountName(0)
-            Dim SystemAccountName As String = SplitAccountName(1)
+            Dim SystemDomain As String = SplitAccountName(0)
+            Dim SystemAccount As String = SplitAccountName(1)
             Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
             Dim identity As WindowsIdentity = Nothing
 
-            If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
 
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 ZipHelper.CreateFromDirectory(folder, zipPath, IO.Compression.CompressionLevel.Fastest, True, System.Text.Encoding.UTF8)
@@ -320,20 +320,20 @@ Public Class upgrades_step1
         ' Write record to the database BackupStatus table, to indicate the backup Failed
         If Session("SecondaryNode") = False Then
             Using connExternal As OleDb.OleDbConnection = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                Dim cmd_ExternalMySQL As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
+                Dim cmd_External As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
 
                 str_Query = "INSERT INTO [BackupStatus] (BackupDate, DBBackupName, WebBackupName, BackupDetail, BackupStatus) "
                 str_Query += "VALUES (?, ?, ?, ?, ?)"
 
-                cmd_ExternalMySQL = New OleDb.OleDbCommand(str_Query, connExternal)
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
-                cmd_ExternalMySQL.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
-                cmd_ExternalMySQL.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupDetail", "Failed manual backup performed by " & Session("FirstName") & " " & Session("Surname") & " (" & Session("UserID") & "). Error = " & ErrorMessage)
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupStatus", False)
+                cmd_External = New OleDb.OleDbCommand(str_Query, connExternal)
+                cmd_External.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
+                cmd_External.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
+                cmd_External.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
+                cmd_External.Parameters.AddWithValue("BackupDetail", "Failed manual backup performed by " & Session("FirstName") & " " & Session("Surname") & " (" & Session("UserID") & "). Error = " & ErrorMessage)
+                cmd_External.Parameters.AddWithValue("BackupStatus", False)
 
                 connExternal.Open()
-                RecordsAffected = cmd_ExternalMySQL.ExecuteNonQuery()
+                RecordsAffected = cmd_External.ExecuteNonQuery()
                 connExternal.Close()
             End Using
         End If
@@ -350,20 +350,20 @@ Public Class upgrades_step1
         ' Write record to the database BackupStatus table, to indicate the backup was a success
         If Session("SecondaryNode") = False Then
             Using connExternal As OleDb.OleDbConnection = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                Dim cmd_ExternalMySQL As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
+                Dim cmd_External As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
 
                 str_Query = "INSERT INTO [BackupStatus] (BackupDate, DBBackupName, WebBackupName, BackupDetail, BackupStatus) "
                 str_Query += "VALUES (?, ?, ?, ?, ?)"
 
-                cmd_ExternalMySQL = New OleDb.OleDbCommand(str_Query, connExternal)
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
-                cmd_ExternalMySQL.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
-                cmd_ExternalMySQL.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupDetail", "Successful manual backup performed by " & Session("FirstName") & " " & Session("Surname") & " (" & Session("UserID") & ") to path " & BackupFilePath.Text & ".")
-                cmd_ExternalMySQL.Parameters.AddWithValue("BackupStatus", True)
+                cmd_External = New OleDb.OleDbCommand(str_Query, connExternal)
+                cmd_External.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
+                cmd_External.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
+                cmd_External.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
+                cmd_External.Parameters.AddWithValue("BackupDetail", "Successful manual backup performed by " & Session("FirstName") & " " & Session("Surname") & " (" & Session("UserID") & ") to path " & BackupFilePath.Text & ".")
+                cmd_External.Parameters.AddWithValue("BackupStatus", True)
 
                 connExternal.Open()
-                RecordsAffected = cmd_ExternalMySQL.ExecuteNonQuery()
+                RecordsAffected = cmd_External.ExecuteNonQuery()
                 connExternal.Close()
             End Using
 
@@ -483,16 +483,16 @@ Public Class upgrades_step1
 
         Try
             Dim SplitAccountName() As String = BackupUserName.Text.Split("\")
-            Dim NetAccountName As String = SplitAccountName(0)
-            Dim SystemAccountName As String = SplitAccountName(1)
-            Dim FILE_COPY_HANDLE As IntPtr = IntPtr.Zero
+            Dim SystemDomain As String = SplitAccountName(0)
+            Dim SystemAccount As String = SplitAccountName(1)
+            Dim ImpersonationToken As IntPtr = IntPtr.Zero
             Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
             Dim identity As WindowsIdentity = Nothing
 
             ' Impersonate user specified in /admin/settings
-            If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_NETWORK, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_NETWORK, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
 
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 ' Stop service
@@ -546,15 +546,13 @@ Public Class upgrades_step1
     Protected Sub DownloadButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DownloadButton.Click
         Dim RecordsAffected As Integer = 0
         Dim str_Query As String = ""
-        Dim NetAccountName As String
+        Dim SystemDomain As String
         Dim SplitAccountName() As String
-        Dim SystemAccountName As String
+        Dim SystemAccount As String
         Dim js As String = ""
-        Dim SystemDomain As String = ""
-        Dim SystemAccount As String = ""
         Dim ProxyServer As String = Session("ProxyServer").ToString()
         Dim objProxy As Object = Nothing
-        Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+        Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim FolderPath As String = Server.MapPath("~")
         Dim startupScript As String = ""
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
@@ -562,16 +560,16 @@ Public Class upgrades_step1
 
         ' Impersonate user specified in /admin/settings
         SplitAccountName = BackupUserName.Text.Split("\")
-        NetAccountName = SplitAccountName(0)
-        SystemAccountName = SplitAccountName(1)
+        SystemDomain = SplitAccountName(0)
+        SystemAccount = SplitAccountName(1)
 
         Upgrade.UpdateUpgradeLogFile("Downloading of file passwordstate_upgrade.zip started.")
 
         Try
 
-            If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
 
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 Dim str_Path As String = FolderPath & "\upgrades\passwordstate\"
@@ -645,30 +643,30 @@ Public Class upgrades_step1
     End Sub
 
     Protected Sub ExtractBuildButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExtractBuildButton.Click
-        Dim NetAccountName As String
+        Dim SystemDomain As String
         Dim SplitAccountName() As String
-        Dim SystemAccountName As String
+        Dim SystemAccount As String
         Dim js As String = ""
         Dim FolderPath As String = Server.MapPath("~")
         Dim ZipFile As String = FolderPath & "\upgrades\passwordstate_upgrade.zip"
         Dim DestinationPath As String = FolderPath & "\upgrades\"
-        Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+        Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
         Dim identity As WindowsIdentity = Nothing
 
 
         ' Impersonate user specified in /admin/settings
         SplitAccountName = BackupUserName.Text.Split("\")
-        NetAccountName = SplitAccountName(0)
-        SystemAccountName = SplitAccountName(1)
+        SystemDomain = SplitAccountName(0)
+        SystemAccount = SplitAccountName(1)
 
         Upgrade.UpdateUpgradeLogFile("Extracting of files in file passwordstate_upgrade.zip started.")
 
         Try
 
             ' Extract files from file passwordstate_upgrade.zip into the /upgrades/passwordstate folder
-            If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 System.IO.Compression.ZipFile.ExtractToDirectory(ZipFile, DestinationPath)
@@ -763,16 +761,16 @@ Public Class upgrades_step1
         Dim FolderPath As String = Server.MapPath("~")
         Dim js As String
         Dim fileNotCopied As Boolean
-        Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+        Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
         Dim identity As WindowsIdentity = Nothing
 
         Try
 
             ' Impersonate user specified in /admin/settings
-            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
 
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 For Each sourceFile As System.IO.FileInfo In source.GetFiles()
@@ -824,15 +822,15 @@ Public Class upgrades_step1
         Dim InputStrings As String() = BackupUserName.Text.Split("\")
         Dim SystemDomain As String = InputStrings(0)
         Dim SystemAccount As String = InputStrings(1)
-        Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+        Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
         Dim identity As WindowsIdentity = Nothing
 
         Try
             ' Impersonate user specified in /admin/settings
-            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
 
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 If IO.Directory.Exists(FolderPath) Then
@@ -881,14 +879,14 @@ Public Class upgrades_step1
         Dim InputStrings As String() = BackupUserName.Text.Split("\")
         Dim SystemDomain As String = InputStrings(0)
         Dim SystemAccount As String = InputStrings(1)
-        Dim FILE_COPY_HANDLE As IntPtr = New IntPtr(0)
+        Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
         Dim identity As WindowsIdentity = Nothing
 
         Try
             ' Impersonate user specified in /admin/settings
-            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_BATCH, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 If System.IO.File.Exists(FilePath) Then
@@ -927,15 +925,15 @@ Public Class upgrades_step1
         Try
 
             Dim SplitAccountName() As String = BackupUserName.Text.Split("\")
-            Dim NetAccountName As String = SplitAccountName(0)
-            Dim SystemAccountName As String = SplitAccountName(1)
-            Dim FILE_COPY_HANDLE As IntPtr = IntPtr.Zero
+            Dim SystemDomain As String = SplitAccountName(0)
+            Dim SystemAccount As String = SplitAccountName(1)
+            Dim ImpersonationToken As IntPtr = IntPtr.Zero
             Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
             Dim identity As WindowsIdentity = Nothing
 
             ' Impersonate user specified in /admin/settings
-            If LogonUser(SystemAccountName, NetAccountName, Session("BackupPassword"), LOGON32_LOGON_NETWORK, LOGON32_PROVIDER_DEFAULT, FILE_COPY_HANDLE) Then
-                identity = New WindowsIdentity(FILE_COPY_HANDLE)
+            If LogonUser(SystemAccount, SystemDomain, Session("BackupPassword"), LOGON32_LOGON_NETWORK, LOGON32_PROVIDER_DEFAULT, ImpersonationToken) Then
+                identity = New WindowsIdentity(ImpersonationToken)
                 newImpersonationcontext = identity.Impersonate()
 
                 ' Start service
@@ -1086,10 +1084,10 @@ Public Class upgrades_step1
             ' Authenticate account
             If str_DomainController <> "" Then
                 ' We have a domain, so we will attempt to authenticate the account's username and password
-                Dim lower_NetAccountName As String = LCase(BackupUserName.Text)
+                Dim lower_BackupUserName As String = LCase(BackupUserName.Text)
 
                 strPath = "LDAP://" & str_DomainController
-                Dim de As DirectoryEntry = New DirectoryEntry(strPath, lower_NetAccountName, Session("BackupPassword"), AuthType)
+                Dim de As DirectoryEntry = New DirectoryEntry(strPath, lower_BackupUserName, Session("BackupPassword"), AuthType)
 
                 Using (de)
                     Dim search As System.DirectoryServices.DirectorySearcher = New System.DirectoryServices.DirectorySearcher(de)
