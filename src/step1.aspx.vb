@@ -320,12 +320,10 @@ Public Class upgrades_step1
         ' Write record to the database BackupStatus table, to indicate the backup Failed
         If Session("SecondaryNode") = False Then
             Using connExternal As OleDb.OleDbConnection = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                Dim cmd_External As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
-
                 str_Query = "INSERT INTO [BackupStatus] (BackupDate, DBBackupName, WebBackupName, BackupDetail, BackupStatus) "
                 str_Query += "VALUES (?, ?, ?, ?, ?)"
 
-                cmd_External = New OleDb.OleDbCommand(str_Query, connExternal)
+                Dim cmd_External As New OleDb.OleDbCommand(str_Query, connExternal)
                 cmd_External.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
                 cmd_External.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
                 cmd_External.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
@@ -350,12 +348,10 @@ Public Class upgrades_step1
         ' Write record to the database BackupStatus table, to indicate the backup was a success
         If Session("SecondaryNode") = False Then
             Using connExternal As OleDb.OleDbConnection = New OleDb.OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-                Dim cmd_External As OleDb.OleDbCommand = New OleDb.OleDbCommand(str_Query, connExternal)
-
                 str_Query = "INSERT INTO [BackupStatus] (BackupDate, DBBackupName, WebBackupName, BackupDetail, BackupStatus) "
                 str_Query += "VALUES (?, ?, ?, ?, ?)"
 
-                cmd_External = New OleDb.OleDbCommand(str_Query, connExternal)
+                Dim cmd_External As New OleDb.OleDbCommand(str_Query, connExternal)
                 cmd_External.Parameters.AddWithValue("BackupDate", Common.GetCurrentDateTime())
                 cmd_External.Parameters.AddWithValue("DBBackupName", BackupFileName.Text & ".bak")
                 cmd_External.Parameters.AddWithValue("WebBackupName", BackupFileName.Text & ".zip")
@@ -397,7 +393,6 @@ Public Class upgrades_step1
             oDataSource = New SqlDataSource()
             oDataSource.ConnectionString = ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString
 
-            Dim dt_BackupStatus As DataTable = New DataTable
             str_Query = "SELECT TOP " & CInt(BackupsToKeep.Text) & " * FROM [BackupStatus] WHERE BackupStatus = 1 ORDER BY BackupDate DESC"
             oDataSource.SelectCommand = str_Query
 
@@ -544,12 +539,9 @@ Public Class upgrades_step1
     End Sub
 
     Protected Sub DownloadButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DownloadButton.Click
-        Dim RecordsAffected As Integer = 0
-        Dim str_Query As String = ""
         Dim SystemDomain As String
         Dim SplitAccountName() As String
         Dim SystemAccount As String
-        Dim js As String = ""
         Dim ProxyServer As String = Session("ProxyServer").ToString()
         Dim objProxy As Object = Nothing
         Dim ImpersonationToken As IntPtr = New IntPtr(0)
@@ -758,9 +750,7 @@ Public Class upgrades_step1
         Dim InputStrings As String() = BackupUserName.Text.Split("\")
         Dim SystemDomain As String = InputStrings(0)
         Dim SystemAccount As String = InputStrings(1)
-        Dim FolderPath As String = Server.MapPath("~")
         Dim js As String
-        Dim fileNotCopied As Boolean
         Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim newImpersonationcontext As WindowsImpersonationContext = Nothing
         Dim identity As WindowsIdentity = Nothing
@@ -788,8 +778,6 @@ Public Class upgrades_step1
                     End Try
 
                 Next
-
-                fileNotCopied = False
 
                 For Each subDir As DirectoryInfo In source.GetDirectories()
                     Dim NextTarget As DirectoryInfo = target.CreateSubdirectory(subDir.Name)
@@ -1059,7 +1047,6 @@ Public Class upgrades_step1
         Dim strPath As String = ""
         Dim str_DomainController As String = ""
         Dim AuthType As Integer = 1
-        Dim DoNTSearchDomain As Boolean = False
         Dim ValidAccount As Boolean = False
 
         Try
