@@ -99,17 +99,17 @@ Public Class upgrades_step1
 
             End If
 
-            Server.ScriptTimeout = "3600"
+            Server.ScriptTimeout = 3600
             Dim _runtimeSection = New HttpRuntimeSection()
-            _runtimeSection.MaxRequestLength = "1024000"
+            _runtimeSection.MaxRequestLength = 1024000
             _runtimeSection.ExecutionTimeout = TimeSpan.FromMinutes(60)
 
             ' Check if Backup/Upgrade account is specified
             ValidateBackupAccountDetails()
         Else
-            Server.ScriptTimeout = "3600"
+            Server.ScriptTimeout = 3600
             Dim _runtimeSection = New HttpRuntimeSection()
-            _runtimeSection.MaxRequestLength = "1024000"
+            _runtimeSection.MaxRequestLength = 1024000
             _runtimeSection.ExecutionTimeout = TimeSpan.FromMinutes(60)
         End If
 
@@ -543,7 +543,7 @@ Public Class upgrades_step1
         Dim SplitAccountName() As String
         Dim SystemAccount As String
         Dim ProxyServer As String = Session("ProxyServer").ToString()
-        Dim objProxy As Object = Nothing
+        Dim objProxy As System.Net.WebProxy = Nothing
         Dim ImpersonationToken As IntPtr = New IntPtr(0)
         Dim FolderPath As String = Server.MapPath("~")
         Dim startupScript As String = ""
@@ -569,7 +569,7 @@ Public Class upgrades_step1
 
                 If ProxyServer <> "" Then
                     objProxy = New System.Net.WebProxy(ProxyServer, True)
-                    objProxy.UseDefaultCredentials = "True"
+                    objProxy.UseDefaultCredentials = True
                     If Session("ProxyUserName").ToString() <> "" Then
                         objProxy.Credentials = New System.Net.NetworkCredential(Session("ProxyUserName").ToString(), Session("ProxyPassword").ToString())
                     End If
